@@ -79,6 +79,7 @@ Partial Class Form1
         Me.Controls.Add(Me.txtName)
         Me.Controls.Add(Me.btnLoad)
         Me.Controls.Add(Me.DataGrid1)
+        Me.Font = New System.Drawing.Font(Me.Font.FontFamily, 7.0!)
         Me.MaximizeBox = False
         Me.Menu = Me.MainMenu1
         Me.MinimizeBox = False

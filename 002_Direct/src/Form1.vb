@@ -2,8 +2,8 @@ Imports System.Data.SqlClient
 
 Public Class Form1
 
-    Protected Const cs As String = _
-        ""
+    Protected ReadOnly cs As String = _
+        ConfigurationManager.ConnectionStrings("Demo").ConnectionString
     Private dataAdapter As SqlDataAdapter
     Private dataSet As DataSet
 
@@ -49,8 +49,7 @@ Public Class Form1
     End Sub
 
     Private Sub btnLoad_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnLoad.Click
-        Dim connection As SqlConnection = New SqlConnection( _
-            "Password=YOUR_PASSWORD;User ID=sa;Initial Catalog=Demo;Data Source=dbserver.example")
+        Dim connection As SqlConnection = New SqlConnection(cs)
         dataAdapter = New SqlDataAdapter("Select * from UgiUser", connection)
         ' The command builder creates the insert, update and delete commands that Update needs
         ' when Flush is pressed.

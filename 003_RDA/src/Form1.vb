@@ -84,7 +84,7 @@ Public Class Form1
             "Password=<password>;" & _
             "Initial Catalog=Demo;Data Source=syncserver.example"
 
-        rda.InternetUrl = "https://syncserver.example/SqlCe/sscesa20.dll"
+        rda.InternetUrl = ConfigurationManager.AppSettings("InternetUrl")
         rda.LocalConnectionString = cs
 
         ' Pull the table down using a query.
@@ -132,7 +132,7 @@ Public Class Form1
             "Password=<password>;" & _
             "Initial Catalog=Demo;Data Source=syncserver.example"
 
-        rda.InternetUrl = "https://syncserver.example/SqlCe/sscesa20.dll"
+        rda.InternetUrl = ConfigurationManager.AppSettings("InternetUrl")
         rda.LocalConnectionString = cs
 
         ' Push the table back to the server.
@@ -197,7 +197,7 @@ Public Class Form1
                 "Persist Security Info=False;" & _
                  "Initial Catalog=Demo;Data Source=."
 
-        rda.InternetUrl = "https://syncserver.example/SqlCeBasic/sscesa20.dll"
+        rda.InternetUrl = ConfigurationManager.AppSettings("InternetUrlBasic")
         rda.LocalConnectionString = cs
         rda.InternetPassword = "<internet-password>"
         rda.InternetLogin = "syncuser"
@@ -217,7 +217,7 @@ Public Class Form1
                 "Persist Security Info=False;" & _
                  "Initial Catalog=Demo;Data Source=."
 
-        rda.InternetUrl = "https://syncserver.example/SqlCeBasic/sscesa20.dll"
+        rda.InternetUrl = ConfigurationManager.AppSettings("InternetUrlBasic")
         rda.LocalConnectionString = cs
         rda.InternetPassword = "<internet-password>"
         rda.InternetLogin = "syncuser"
