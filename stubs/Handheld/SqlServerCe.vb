@@ -195,7 +195,7 @@ Namespace System.Data.SqlServerCe
         End Sub
 
         Private Sub Run(ByVal work As Action(Of SqliteConnection))
-            Using conn As New SqliteConnection(LocalConnectionString.Replace("\", "/"))
+            Using conn As SqliteConnection = New SqlCeConnection(LocalConnectionString).Inner
                 Try
                     conn.Open()
                     work(conn)
