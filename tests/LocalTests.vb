@@ -25,8 +25,9 @@ Public Class LocalTests
         Assert.Equal("Paolo", form.txtName.Text)
     End Sub
 
-    <Fact> Sub UpdateCommitsTheEditIntoTheCurrentRow()
+    <Fact> Sub UpdateCommitsTheEditIntoTheCurrentRowAndDoesNothingBeforeLoad()
         Click(form.cmdCreate)
+        Click(form.btnUpdate)
         Dim table As DataTable = Load()
         Edit(form.txtSurname, "Neroni", form.btnUpdate)
         Assert.Equal("Neroni", table.Rows(0)("Surname", DataRowVersion.Current))

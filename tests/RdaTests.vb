@@ -33,8 +33,9 @@ Public Class RdaTests
         Assert.Equal(3, Load().Rows.Count)
     End Sub
 
-    <Fact> Sub LoadUpdateAndFlushWorkOnThePulledTable()
+    <Fact> Sub LoadUpdateAndFlushWorkOnThePulledTableAndUpdateDoesNothingBeforeLoad()
         Click(form.cmdPull)
+        Click(form.btnUpdate)
         Load()
         Edit(form.txtSurname, "Galli Rossi", form.btnUpdate)
         Assert.Equal({"Update complete"}, Click(form.btnFlush))

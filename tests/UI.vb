@@ -15,16 +15,16 @@ Module UI
 
     Function Click(ByVal button As Button) As List(Of String)
         Dim said As New List(Of String)
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                                       said.Add(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
-                                       box.Close()
-                                   Next
-                               End Sub
-        timer.Start()
-        button.PerformClick()
-        timer.Dispose()
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                           said.Add(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+                                           box.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            button.PerformClick()
+        End Using
         Return said
     End Function
 

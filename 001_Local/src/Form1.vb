@@ -66,6 +66,7 @@ Public Class Form1
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
         Dim currencyManager As CurrencyManager
 
+        If dataSet Is Nothing Then Return
         currencyManager = Me.BindingContext.Item(dataSet.Tables(0))
         ' Commits the text box edits into the current DataRow; Flush can't see an edit that is
         ' still pending.

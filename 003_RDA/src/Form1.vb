@@ -56,6 +56,7 @@ Public Class Form1
         ' edit still being typed is not yet in the DataTable, so Flush would not send it. The key
         ' must be the same table object the bindings use, or a different CurrencyManager is
         ' returned.
+        If dataSet Is Nothing Then Return
         Dim cm As CurrencyManager = CType(MyBase.BindingContext(dataSet.Tables(0)), CurrencyManager)
         cm.EndCurrentEdit()
     End Sub
