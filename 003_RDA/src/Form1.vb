@@ -155,8 +155,8 @@ Public Class Form1
         Try
             ' Try to drop the table if it exists from a previous run.
             ExecSql("DROP TABLE VeldariaUser")
-        Catch eTableStillExists As SqlServerCe.SqlCeException
-            DisplaySQLCEErrors(eTableStillExists)
+        Catch eTableMissing As SqlServerCe.SqlCeException
+            DisplaySQLCEErrors(eTableMissing)
         Finally
             Try
                 ' Pull the table down.
