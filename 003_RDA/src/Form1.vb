@@ -57,7 +57,7 @@ Public Class Form1
         ' must be the same table object the bindings use, or a different CurrencyManager is
         ' returned.
         If dataSet Is Nothing Then Return
-        Dim cm As CurrencyManager = CType(MyBase.BindingContext(dataSet.Tables(0)), CurrencyManager)
+        Dim cm As CurrencyManager = MyBase.BindingContext(dataSet.Tables(0))
         cm.EndCurrentEdit()
     End Sub
 
